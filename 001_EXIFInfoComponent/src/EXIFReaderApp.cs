@@ -98,6 +98,7 @@ namespace EXIFInfoComponent
 				if(_ei!=null) _ei.Changed -= new EventHandler(EI_Changed);
 				_ei = new EXIFInfo(bmp);
 				_ei.Changed += new EventHandler(EI_Changed);
+				FormatEXIFInfo(_ei);
 				return _ei;
 			}
 		}
@@ -108,11 +109,10 @@ namespace EXIFInfoComponent
 			string[] val;
 			string s1 = ei.SubjectDistance;			
 			val = s1.Split(" ".ToCharArray());
-			if(val.Length < 2)
-				return;
-			// d is the leading number of the subject distance, for example 2.5 from "2.5 m.". A
-			// non-numeric first word such as "Not" from "Not Recorded" makes Parse throw.
-			double d = double.Parse(val[0]);
+			// d is the leading number of the subject distance, for example 2.5 from "2.5 m.";
+			// "Not Recorded" has none and is left as it is.
+			double d;
+			if(double.TryParse(val[0], out d))
 			switch(this.SubjectDistanceUnits)
 			{
 				case UnitTypes.Feet:	// Feet
@@ -129,19 +129,20 @@ namespace EXIFInfoComponent
 				// default is Meters - do nothing
 			}
 
+			// f is the focal length's own number, for example 50 from "50 mm."
+			double f;
+			if(double.TryParse(ei.FocalLength.Split(" ".ToCharArray())[0], out f))
 			switch(this.FocalLengthUnits)
 			{
 				case UnitTypes.Feet:	// Feet
-					// Uses d, the subject distance value, as the input to the millimetre
-					// conversion.
-					ei.FocalLength = Math.Round(d * 0.00328084, 2).ToString() + " ft.";
+					ei.FocalLength = Math.Round(f * 0.00328084, 2).ToString() + " ft.";
 					break;
 				case UnitTypes.Inches:	// Inches
 					// 12 inches per foot
-					ei.FocalLength = Math.Round(d * 0.00328084 * 12, 2).ToString() + " in.";
+					ei.FocalLength = Math.Round(f * 0.00328084 * 12, 2).ToString() + " in.";
 					break;
 				case UnitTypes.Meters: // meters
-					ei.FocalLength = Math.Round(d * 0.001, 2).ToString() + " m.";
+					ei.FocalLength = Math.Round(f * 0.001, 2).ToString() + " m.";
 					break;
 				// default is Milimeters - do nothing
 			}
@@ -220,7 +221,9 @@ namespace EXIFInfoComponent
 
 		public EXIFInfo GetEXIFData(Bitmap bmp)
 		{
-			return new EXIFInfo(bmp);
+			EXIFInfo ei = new EXIFInfo(bmp);
+			FormatEXIFInfo(ei);
+			return ei;
 		}
 	}
 }

@@ -21,8 +21,8 @@ namespace EXIFInfoComponent
 			ISelectionService s;
 			s = ((ISelectionService)(sender));
 			Control ctrl;
-			// A selection that is a component but not a Control would make this cast throw.
-			ctrl = ((Control)s.PrimarySelection);
+			// A selection that is a component but not a Control leaves no active control.
+			ctrl = s.PrimarySelection as Control;
 
 			if(ctrl != null)
 				r.ActiveControl = ctrl;

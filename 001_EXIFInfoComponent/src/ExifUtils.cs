@@ -66,8 +66,7 @@ namespace EXIFInfoComponent
 					// extract a fraction as an Int32
 					sn = BitConverter.ToInt32(b, 0);
 					sd = BitConverter.ToInt32(b, 4);
-					// A numerator of 1 returns only the denominator, so 1/250 yields "250".
-					if(sn == 1) return sd.ToString(); // no fraction..
+					if(sd == 1) return sn.ToString(); // no fraction..
 					r = (double)sn/sd;
 					// The "###.###" format gives an empty string for zero and drops the leading
 					// zero, so 0.5 yields ".5".

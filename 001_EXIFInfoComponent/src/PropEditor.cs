@@ -32,11 +32,11 @@ namespace EXIFInfoComponent
           // closes whether or not the user confirmed.
           EdForm f = new EdForm(reader);
           edSvc.ShowDialog(f);	// Displays the modal dialog  
-          reader.SubjectDistanceUnits = f.SubjectDistanceUnits;
+          reader.SubjectDistanceUnits = value = f.SubjectDistanceUnits;
         }
       }
-      // The units are written straight onto the reader, so the edited property's own value is
-      // handed back as it was.
+      // The chosen units are handed back as well, for the property grid sets the property to what
+      // the editor returns.
       return value;
     }
 

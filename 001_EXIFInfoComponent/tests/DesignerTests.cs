@@ -79,7 +79,9 @@ namespace EXIFInfoComponent.Tests
 			Assert.Equal(UITypeEditorEditStyle.Modal, editor.GetEditStyle(withReader));
 			Assert.Equal(UITypeEditorEditStyle.None, editor.GetEditStyle(new Context()));
 
-			Assert.Equal(UnitTypes.Inches, AnswerEdForm(UnitTypes.Feet, () => editor.EditValue(withReader, withReader, reader.SubjectDistanceUnits)));
+			object edited = null;
+			Assert.Equal(UnitTypes.Inches, AnswerEdForm(UnitTypes.Feet, () => edited = editor.EditValue(withReader, withReader, reader.SubjectDistanceUnits)));
+			Assert.Equal(UnitTypes.Feet, edited);
 			Assert.Equal(UnitTypes.Feet, reader.SubjectDistanceUnits);
 
 			Context noService = new Context { Instance = reader };
