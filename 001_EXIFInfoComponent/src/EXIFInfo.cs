@@ -69,10 +69,8 @@ namespace EXIFInfoComponent
 
 		public EXIFInfo(string sFormat)
 		{
-			// Splitting on both comma and space yields an empty entry between them, so the index
-			// positions used below match only some layouts of the text from ToString; too few
-			// fields throws IndexOutOfRangeException.
-			string[] sa = sFormat.Split(", ".ToCharArray());		
+			// Fields are separated by ", "; a label is followed by one space and the whole value.
+			string[] sa = sFormat.Split(new string[] { ", " }, StringSplitOptions.None);
 			string[] temp;
 
 			// Aperture
@@ -81,23 +79,23 @@ namespace EXIFInfoComponent
 			// Exposure Time
 			this._ExposureTime = temp[1].Trim();
 			// FocalLength
-			this._FocalLength = sa[1].Trim().Split(" ".ToCharArray())[1];
+			this._FocalLength = sa[1].Split(" ".ToCharArray(), 2)[1];
 			// Subject Distance
-			this._SubjectDistance = sa[2].Trim().Split(" ".ToCharArray())[1];
+			this._SubjectDistance = sa[2].Split(" ".ToCharArray(), 2)[1];
 			// Meter Mode
-			this._MeterMode = sa[3].Trim().Split(" ".ToCharArray())[1];
+			this._MeterMode = sa[3].Split(" ".ToCharArray(), 2)[1];
 			// Exposure Bias
-			this._ExposureBias = sa[4].Trim().Split(" ".ToCharArray())[1];
+			this._ExposureBias = sa[4].Split(" ".ToCharArray(), 2)[1];
 			// Date
 			this._Date = sa[5].Trim();
 			// ISO
-			this._ISO = sa[6].Trim().Split(" ".ToCharArray())[1];
+			this._ISO = sa[6].Split(" ".ToCharArray(), 2)[1];
 			// ImageHeight
-			this._ImageHeight = sa[7].Trim().Split(" ".ToCharArray())[1];
+			this._ImageHeight = sa[7].Trim();
 			// ImageWidth
-			this._ImageWidth = sa[8].Trim().Split(" ".ToCharArray())[1];
+			this._ImageWidth = sa[8].Trim();
 			// Model
-			this._Model = sa[9].Trim().Split(" ".ToCharArray())[1];
+			this._Model = sa[9].Trim();
 		}
 
 		public string Aperture 
