@@ -18,8 +18,9 @@ Public Class GoogleSearchService
 
     Public Sub New()
         ' The endpoint is set in the constructor, so callers can still change Url before the
-        ' first call.
-        Me.Url = "http://api.google.com/search/beta2"
+        ' first call; the appSettings value GoogleBoxVB.GoogleSearchService, where there is one,
+        ' takes the place of the default address.
+        Me.Url = If(System.Configuration.ConfigurationManager.AppSettings("GoogleBoxVB.GoogleSearchService"), "http://api.google.com/search/beta2")
     End Sub
 
     ''' <summary>

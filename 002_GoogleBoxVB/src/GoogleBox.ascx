@@ -1,0 +1,2 @@
+<%@ Control AutoEventWireup="false" Inherits="GoogleBoxVB.GoogleBox" %>
+<asp:Label id="resultList" runat="server" />

@@ -1,0 +1,1 @@
+../../src/GoogleBox.ascx
