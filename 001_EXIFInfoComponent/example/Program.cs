@@ -24,7 +24,6 @@ namespace EXIFReaderExample
 			IDesignerHost host = (IDesignerHost)surface.GetService(typeof(IDesignerHost));
 			PictureBox pictureBox = (PictureBox)host.CreateComponent(typeof(PictureBox), "pictureBox1");
 			pictureBox.Image = new Bitmap(args[0]);
-			pictureBox.Parent = (Control)host.RootComponent;
 			EXIFReader reader = (EXIFReader)host.CreateComponent(typeof(EXIFReader), "exifReader1");
 			((ISelectionService)surface.GetService(typeof(ISelectionService))).SetSelectedComponents(new object[] { pictureBox });
 

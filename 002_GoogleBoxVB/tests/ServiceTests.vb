@@ -1,5 +1,3 @@
-Imports System.Web.Services.Protocols
-
 <Collection("stand-in")>
 Public Class ServiceTests
 

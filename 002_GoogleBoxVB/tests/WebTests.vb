@@ -1,5 +1,3 @@
-Imports System.Net
-
 ''' <summary>
 ''' Pages served by Mono's ASP.NET host behind nginx (the command in the README's test section starts
 ''' them): /Default.aspx from src/, and the pages in tests/pages at /tests/, which use the project's
