@@ -79,13 +79,17 @@ namespace EXIFInfoComponent
 
 			// show the dialog
 			edf.ShowDialog();
-			// Changing the property directly bypasses the designer, so the change is announced
-			// below to mark the form dirty and make it undoable.
-			r.SubjectDistanceUnits = edf.SubjectDistanceUnits;
-			
 			// get reference to the ComponentChangeService
 			IComponentChangeService ccs;
 			ccs = (IComponentChangeService)(this.GetService(typeof(IComponentChangeService)));			
+			// Changing the property directly bypasses the designer, so the change is announced
+			// before and after it to mark the form dirty and make it undoable.
+			if(ccs != null)
+				ccs.OnComponentChanging(r, TypeDescriptor.GetProperties(typeof(EXIFReader))["SubjectDistanceUnits"]);
+			r.SubjectDistanceUnits = edf.SubjectDistanceUnits;
+			edf.Dispose();
+			f.Dispose();
+			
 			// announce the change via the service, if it is available (should be)
 
 			if(ccs != null)

@@ -55,10 +55,9 @@ namespace EXIFInfoComponent
 					return s.Substring(0, len);
 				case 3:		// extract the unit as a unsigned short
 				case 4:
-					// Type 4 (LONG) is also read as a signed 16-bit value from the first two
-					// bytes, so values above 32767 come out wrong. The NUL search here never finds
-					// one in a number string.
-					s = System.BitConverter.ToInt16(b, 0).ToString();
+					// Type 3 (SHORT) is an unsigned 16-bit value and type 4 (LONG) an unsigned
+					// 32-bit one. The NUL search here never finds one in a number string.
+					s = (pi.Type == 3 ? System.BitConverter.ToUInt16(b, 0) : System.BitConverter.ToUInt32(b, 0)).ToString();
 					len = s.IndexOf('\0');
 					if(len < 0) len = s.Length;
 					return s.Substring(0, len);

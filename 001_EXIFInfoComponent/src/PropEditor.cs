@@ -33,6 +33,7 @@ namespace EXIFInfoComponent
           EdForm f = new EdForm(reader);
           edSvc.ShowDialog(f);	// Displays the modal dialog  
           reader.SubjectDistanceUnits = value = f.SubjectDistanceUnits;
+          f.Dispose();
         }
       }
       // The chosen units are handed back as well, for the property grid sets the property to what

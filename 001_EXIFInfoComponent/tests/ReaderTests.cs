@@ -38,6 +38,18 @@ namespace EXIFInfoComponent.Tests
 				"2004:06:12 14:30:00", "200", "48", "64", "Canon EOS 10D" }, Values(reader.GetEXIFData(box)));
 			Assert.Equal(new string[] { "", "", "", "Not Recorded", "", "0", "", "", "48", "64", "Unknown" },
 				Values(reader.GetEXIFData(Picture("no-exif.jpg"))));
+
+			// an ISO above 32767, as a SHORT and as a LONG
+			Bitmap high = Picture("full-exif.jpg");
+			System.Drawing.Imaging.PropertyItem iso = high.GetPropertyItem(0x8827);
+			iso.Value = BitConverter.GetBytes((ushort)51200);
+			high.SetPropertyItem(iso);
+			Assert.Equal("51200", reader.GetEXIFData(high).ISO);
+			iso.Type = 4;
+			iso.Len = 4;
+			iso.Value = BitConverter.GetBytes(102400u);
+			high.SetPropertyItem(iso);
+			Assert.Equal("102400", reader.GetEXIFData(high).ISO);
 		}
 
 		[Fact]

@@ -111,10 +111,11 @@ Public MustInherit Class GoogleBox
 
     Private Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         'we're dealing with a freshly baked result list
-        Dim result As String
+        'grab results from cache, in one read, so an entry that expires meanwhile is not lost
+        Dim result As String = If(_cacheMinutes = 0, Nothing, Cache.Item(CacheKey))
 
         'if grabbing results from cache is disabled or the cache item is empty
-        If _cacheMinutes = 0 OrElse IsNothing(Cache.Item(CacheKey)) Then
+        If _cacheMinutes = 0 OrElse IsNothing(result) Then
             'if there's no license key, throw an error
             If _key = "" Then
                 ' This is outside the Try, so a missing key raises an error instead of showing
@@ -136,9 +137,6 @@ Public MustInherit Class GoogleBox
                 ' service again.
                 result = _errorMessage
             End Try
-        Else
-            'grab results from cache
-            result = Cache.Item(_cacheKey)
         End If
         'output the result
         resultList.Text = result
