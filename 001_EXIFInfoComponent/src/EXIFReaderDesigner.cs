@@ -82,10 +82,12 @@ namespace EXIFInfoComponent
 			// get reference to the ComponentChangeService
 			IComponentChangeService ccs;
 			ccs = (IComponentChangeService)(this.GetService(typeof(IComponentChangeService)));			
+			PropertyDescriptor pd;
+			pd = TypeDescriptor.GetProperties(typeof(EXIFReader))["SubjectDistanceUnits"];
 			// Changing the property directly bypasses the designer, so the change is announced
 			// before and after it to mark the form dirty and make it undoable.
 			if(ccs != null)
-				ccs.OnComponentChanging(r, TypeDescriptor.GetProperties(typeof(EXIFReader))["SubjectDistanceUnits"]);
+				ccs.OnComponentChanging(r, pd);
 			r.SubjectDistanceUnits = edf.SubjectDistanceUnits;
 			edf.Dispose();
 			f.Dispose();
@@ -94,8 +96,6 @@ namespace EXIFInfoComponent
 
 			if(ccs != null)
 			{
-				PropertyDescriptor pd;
-				pd = TypeDescriptor.GetProperties(typeof(EXIFReader))["SubjectDistanceUnits"];
 				// The old value was saved before the dialog ran, so the change service receives
 				// the before and after units together.
 				ccs.OnComponentChanged(r, pd, OldSubjectDistanceUnits, r.SubjectDistanceUnits);
