@@ -116,7 +116,7 @@ namespace EXIFInfoComponent
 		/// </summary>
 		public static string GetISOSpeedRating(Bitmap bmp)
 		{
-		return ExifUtils.GetEXIFPropertyByID(bmp, unchecked((int)0x8827));
+		return ExifUtils.GetEXIFPropertyByID(bmp, 0x8827);
 		}
 		// ----
 		// functions for SubjectDistance and Exposure Bias
@@ -125,7 +125,7 @@ namespace EXIFInfoComponent
 		/// </summary>
 		public static string GetSubjectDistance(Bitmap bmp)
 		{
-			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, unchecked((int)0x9206));
+			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, 0x9206);
 			if(sResult.Length > 0)
 				return sResult + " m." ;
 			else
@@ -136,7 +136,7 @@ namespace EXIFInfoComponent
 		/// </summary>
 		public static string GetExposureBiasValue(Bitmap bmp)
 		{
-			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, unchecked((int)0x9204));
+			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, 0x9204);
 			if(sResult.Length == 0) sResult = "0";
 			return sResult;
 		}
@@ -145,7 +145,7 @@ namespace EXIFInfoComponent
 		/// </summary>
 		public static string GetFocalLength(Bitmap bmp)
 		{
-			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, unchecked((int)0x920A));
+			string sResult = ExifUtils.GetEXIFPropertyByID(bmp, 0x920A);
 			if(sResult.Length > 0)
 				return sResult + " mm." ;
 			else
@@ -156,7 +156,7 @@ namespace EXIFInfoComponent
 		/// </summary>
 		public static string GetOriginalDate(Bitmap bmp)
 		{
-			return ExifUtils.GetEXIFPropertyByID(bmp, unchecked((int)0x9003));
+			return ExifUtils.GetEXIFPropertyByID(bmp, 0x9003);
 		}
 		/// <summary>
 		/// get the Exif Property as a string, by a given ID.
@@ -203,9 +203,9 @@ namespace EXIFInfoComponent
 				return string.Empty;
 			
 			// "i" is now the index of the property item we're after.
-			// "A" holds the value corresponding to the metering mode
+			// "pi.Value" holds the value corresponding to the metering mode
 			// see ref "ID 37383" in the Exif 2.2 specs.
-			PropertyItem pi = (PropertyItem)bmp.PropertyItems.GetValue(i);		
+			PropertyItem pi = bmp.PropertyItems[i];		
 			if(pi == null)
 				return string.Empty;
 
@@ -248,9 +248,9 @@ namespace EXIFInfoComponent
 				return string.Empty;
 			
 			// "i" is now the index of the property item we're after.
-			// "A" holds the value corresponding to the ExposureTime.
+			// "pi.Value" holds the value corresponding to the ExposureTime.
 			// See ref "ID 33434" in the Exif 2.2 specs.
-			PropertyItem pi = (PropertyItem)bmp.PropertyItems.GetValue(i);		
+			PropertyItem pi = bmp.PropertyItems[i];		
 			if(pi == null)
 				return string.Empty;
 
@@ -292,8 +292,8 @@ namespace EXIFInfoComponent
 				return string.Empty;
 			
 			// "i" is now the index of the property item we're after.
-			// "A" holds the value corresponding to the ApertureValue.
-			PropertyItem pi = (PropertyItem)bmp.PropertyItems.GetValue(i);		
+			// "pi.Value" holds the value corresponding to the ApertureValue.
+			PropertyItem pi = bmp.PropertyItems[i];		
 			if(pi == null)
 				return string.Empty;
 
@@ -306,7 +306,7 @@ namespace EXIFInfoComponent
 			double x = (double)numerator / denominator; // get Y
 			// f-number = √2 raised to the APEX value; for example 5/1 gives √2^5 ≈ 5.66, which
 			// rounds to f/5.7.
-			double ax = (Math.Pow(Math.Sqrt(2), x));
+			double ax = Math.Pow(Math.Sqrt(2), x);
 			return "f/" + Math.Round(ax,1).ToString();
 		}
 	}
