@@ -16,10 +16,10 @@ namespace EXIFInfoComponent
 
 			// The selected control is remembered on the reader so that later Model edits write
 			// into that control's image.
-			r = ((EXIFReader)(this.Component));
+			r = (EXIFReader)this.Component;
 
 			ISelectionService s;
-			s = ((ISelectionService)(sender));
+			s = (ISelectionService)sender;
 			Control ctrl;
 			// A selection that is a component but not a Control leaves no active control.
 			ctrl = s.PrimarySelection as Control;
@@ -34,7 +34,7 @@ namespace EXIFInfoComponent
 		{
 			base.Initialize (component);
 			ISelectionService s;
-			s = ((ISelectionService)(this.GetService(typeof(System.ComponentModel.Design.ISelectionService))));
+			s = (ISelectionService)this.GetService(typeof(ISelectionService));
 			// Without the selection service the reader's active control is never set, and Model
 			// edits have no target image.
 			if(s != null)
@@ -47,7 +47,7 @@ namespace EXIFInfoComponent
 			if(disposing)
 			{
 				ISelectionService s;
-				s = ((ISelectionService)(this.GetService(typeof(System.ComponentModel.Design.ISelectionService))));
+				s = (ISelectionService)this.GetService(typeof(ISelectionService));
 				// The handler is detached on disposal so the selection service keeps no reference
 				// to a disposed designer.
 				if(s != null)
@@ -68,7 +68,6 @@ namespace EXIFInfoComponent
 
 		private void OnShowFormat(object sender, EventArgs e)
 		{
-			EdForm f = new EdForm();
 			EXIFReader r = (EXIFReader)this.Component;
 
 			// have to instantiate an EdForm and pass in the current FormatType...
@@ -81,7 +80,7 @@ namespace EXIFInfoComponent
 			edf.ShowDialog();
 			// get reference to the ComponentChangeService
 			IComponentChangeService ccs;
-			ccs = (IComponentChangeService)(this.GetService(typeof(IComponentChangeService)));			
+			ccs = (IComponentChangeService)this.GetService(typeof(IComponentChangeService));			
 			PropertyDescriptor pd;
 			pd = TypeDescriptor.GetProperties(typeof(EXIFReader))["SubjectDistanceUnits"];
 			// Changing the property directly bypasses the designer, so the change is announced
@@ -90,7 +89,6 @@ namespace EXIFInfoComponent
 				ccs.OnComponentChanging(r, pd);
 			r.SubjectDistanceUnits = edf.SubjectDistanceUnits;
 			edf.Dispose();
-			f.Dispose();
 			
 			// announce the change via the service, if it is available (should be)
 

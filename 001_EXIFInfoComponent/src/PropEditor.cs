@@ -27,7 +27,7 @@ namespace EXIFInfoComponent
 
         if (edSvc != null)
         {
-          EXIFReader reader = ((EXIFReader)context.Instance);
+          EXIFReader reader = (EXIFReader)context.Instance;
           // The dialog is seeded from the reader, and its chosen units are copied back after it
           // closes whether or not the user confirmed.
           EdForm f = new EdForm(reader);
