@@ -12,9 +12,6 @@ namespace EXIFInfoComponent
 	/// through the eleven-string constructor.
 	/// </summary>
 	[TypeConverter(typeof(EXIFInfoConverter))]
-	/// <summary>
-	/// Summary description for EXIFInfo.
-	/// </summary>
 	public class EXIFInfo
 	{
 		public event EventHandler Changed;

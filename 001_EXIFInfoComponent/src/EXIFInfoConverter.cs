@@ -25,9 +25,6 @@ namespace EXIFInfoComponent
 					throw new ArgumentException("Can not convert '" + (string)value + "' to EXIFInfo"); 
 				}				
 			}			
-			if (value is InstanceDescriptor) {			
-				return base.ConvertFrom(context, culture, value);
-			}
 			return base.ConvertFrom(context, culture, value);
 		}
 		
