@@ -107,8 +107,7 @@ namespace EXIFInfoComponent
 		{
 			// split the subject distance..
 			string[] val;
-			string s1 = ei.SubjectDistance;			
-			val = s1.Split(" ".ToCharArray());
+			val = ei.SubjectDistance.Split(" ".ToCharArray());
 			// d is the leading number of the subject distance, for example 2.5 from "2.5 m.";
 			// "Not Recorded" has none and is left as it is.
 			double d;
@@ -202,13 +201,12 @@ namespace EXIFInfoComponent
 				int i = Array.IndexOf(bmpSource.PropertyIdList, 0x110);
 				System.Drawing.Imaging.PropertyItem pi = bmpSource.PropertyItems[i];
 			
-				string sTemp = "";
 				// The value is stored as ASCII with a terminating NUL, so Len counts the added
 				// zero.
-				sTemp = ((EXIFInfo)Source).Model + '\0';				
+				string sTemp = ((EXIFInfo)Source).Model + '\0';				
 				pi.Len = sTemp.Length;
 				System.Text.ASCIIEncoding enc = new System.Text.ASCIIEncoding();
-				Byte[] val = enc.GetBytes(sTemp.ToCharArray());						
+				Byte[] val = enc.GetBytes(sTemp);						
 				pi.Value = val;	
 				// update the bitmap
 				bmpSource.SetPropertyItem(pi);			
