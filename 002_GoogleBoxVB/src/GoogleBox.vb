@@ -115,7 +115,7 @@ Public MustInherit Class GoogleBox
         Dim result As String = If(_cacheMinutes = 0, Nothing, Cache.Item(CacheKey))
 
         'if grabbing results from cache is disabled or the cache item is empty
-        If _cacheMinutes = 0 OrElse IsNothing(result) Then
+        If IsNothing(result) Then
             'if there's no license key, throw an error
             If _key = "" Then
                 ' This is outside the Try, so a missing key raises an error instead of showing
